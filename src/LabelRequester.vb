@@ -9,9 +9,9 @@ Class LabelRequester
     ''' Certify and production each have their own API name. Test uses the production API name on
     ''' the test host.
     ''' </summary>
-    Private Const m_ksXML_UPS_CERTIFY_URL As String = "https://secure.shippingapis.com/ShippingAPI.dll?API=DelivConfirmCertifyV3&XML="
-    Private Const m_ksXML_UPS_PRODUCTION_URL As String = "https://secure.shippingapis.com/ShippingAPI.dll?API=DeliveryConfirmationV3&XML="
-    Private Const m_ksXML_UPS_TEST_URL As String = "http://testing.shippingapis.com/ShippingAPITest.dll?API=DeliveryConfirmationV3&XML="
+    Private Const m_ksXML_USPS_CERTIFY_URL As String = "https://secure.shippingapis.com/ShippingAPI.dll?API=DelivConfirmCertifyV3&XML="
+    Private Const m_ksXML_USPS_PRODUCTION_URL As String = "https://secure.shippingapis.com/ShippingAPI.dll?API=DeliveryConfirmationV3&XML="
+    Private Const m_ksXML_USPS_TEST_URL As String = "http://testing.shippingapis.com/ShippingAPITest.dll?API=DeliveryConfirmationV3&XML="
 
     ''' <summary>
     ''' &amp; is replaced first so the entities added by the later replacements are not escaped
@@ -125,13 +125,13 @@ Class LabelRequester
     Private Sub BuildXML(ByVal TheShippingTransaction As USPSShippingTransaction, ByVal LabelTransaction As TransactionState, ByRef LabelProductionMode As String, ByRef strMethod As String, ByVal TheAccountLicense As LicenseInfo)
 
         If LabelProductionMode = "Certify" Then
-            LabelTransaction.SB.Append(m_ksXML_UPS_CERTIFY_URL)
+            LabelTransaction.SB.Append(m_ksXML_USPS_CERTIFY_URL)
             strMethod = "DelivConfirmCertifyV3.0"
         ElseIf LabelProductionMode = "Production" Then
-            LabelTransaction.SB.Append(m_ksXML_UPS_PRODUCTION_URL)
+            LabelTransaction.SB.Append(m_ksXML_USPS_PRODUCTION_URL)
             strMethod = "DeliveryConfirmationV3.0"
         Else
-            LabelTransaction.SB.Append(m_ksXML_UPS_TEST_URL)
+            LabelTransaction.SB.Append(m_ksXML_USPS_TEST_URL)
             strMethod = "DeliveryConfirmationV3.0"
         End If
 
