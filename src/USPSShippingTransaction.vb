@@ -17,9 +17,9 @@ Imports System.Text.RegularExpressions
     Private m_bAddressServiceRequestedFlag As Boolean
     Private m_enmLabelOption As USPSShippingTransaction.LabelOptions
     Private m_strSenderEmailFriendlyName As String
-    Private m_strFromName As String
+    Private m_strSenderEmailAddress As String
     Private m_strReceipientEmailFriendlyName As String
-    Private m_StrReceiverEmailAddress As String
+    Private m_strRecipientEmailAddress As String
     Private m_oConsigneeAddressInformation As _AddressBase
     Private m_oShipFromAddressInformation As _AddressBase
     Private m_dtDefaultDateObject As Date
@@ -57,8 +57,8 @@ Imports System.Text.RegularExpressions
         m_bAddressServiceRequestedFlag = False
         m_enmLabelOption = LabelOptions.LabelWithCustomerReceipt
         m_strSenderEmailFriendlyName = ""
-        m_strFromName = ""
-        m_StrReceiverEmailAddress = ""
+        m_strSenderEmailAddress = ""
+        m_strRecipientEmailAddress = ""
         m_strReceipientEmailFriendlyName = ""
 
         m_oConsigneeAddressInformation = New _AddressBase
@@ -92,19 +92,19 @@ Imports System.Text.RegularExpressions
 
         UspsUtilities.Trim(m_strCustomerReferenceNumber)
         UspsUtilities.Trim(m_strSenderEmailFriendlyName)
-        UspsUtilities.Trim(m_strFromName)
+        UspsUtilities.Trim(m_strSenderEmailAddress)
         UspsUtilities.Trim(m_strReceipientEmailFriendlyName)
-        UspsUtilities.Trim(m_StrReceiverEmailAddress)
+        UspsUtilities.Trim(m_strRecipientEmailAddress)
 
         m_oConsigneeAddressInformation.CheckAddress()
         m_oShipFromAddressInformation.CheckAddress()
 
 
-        If m_strFromName <> "" Then
+        If m_strSenderEmailAddress <> "" Then
 
             ' Me(...) calls the default property IsEmailAddressValid.
-            If Me(m_strFromName) Then
-                ValidateEmailAddress(m_strFromName)
+            If Me(m_strSenderEmailAddress) Then
+                ValidateEmailAddress(m_strSenderEmailAddress)
             Else
                 ErrorMessage = "INVALID SENDER EMAIL ADDRESS"
                 blnReturnvalue = False
@@ -114,10 +114,10 @@ Imports System.Text.RegularExpressions
 
 
         If blnReturnvalue Then
-            If m_StrReceiverEmailAddress <> "" Then
+            If m_strRecipientEmailAddress <> "" Then
 
-                If Me(m_StrReceiverEmailAddress) Then
-                    ValidateEmailAddress(m_StrReceiverEmailAddress)
+                If Me(m_strRecipientEmailAddress) Then
+                    ValidateEmailAddress(m_strRecipientEmailAddress)
                 Else
                     ErrorMessage = "INVALID RECIPIENT EMAIL ADDRESS"
                     blnReturnvalue = False
@@ -159,11 +159,11 @@ Imports System.Text.RegularExpressions
 
     Public Property RecipientEmailAddress() As String
         Get
-            Return m_StrReceiverEmailAddress
+            Return m_strRecipientEmailAddress
         End Get
         Set(ByVal Value As String)
             If Not IsNothing(Value) Then
-                m_StrReceiverEmailAddress = Value.Trim
+                m_strRecipientEmailAddress = Value.Trim
             End If
         End Set
     End Property
@@ -181,11 +181,11 @@ Imports System.Text.RegularExpressions
 
     Public Property SenderEmailAddress() As String
         Get
-            Return m_strFromName
+            Return m_strSenderEmailAddress
         End Get
         Set(ByVal Value As String)
             If Not IsNothing(Value) Then
-                m_strFromName = Value.Trim
+                m_strSenderEmailAddress = Value.Trim
             End If
         End Set
     End Property
