@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 <Serializable()> Public Class USPSShippingTransaction
 
     Private m_intWeightInOunces As Integer
-    Private m_BSelectedService As USPSShippingTransaction.Services
+    Private m_enmSelectedService As USPSShippingTransaction.Services
     Private m_bRequestSeperateReceiptPage As Boolean
     Private m_strAlternateShipFromZipCode As String
     Private m_enmLabelImageType As USPSDeliveryConfirmationService.ImageTypes
@@ -49,7 +49,7 @@ Imports System.Text.RegularExpressions
     Public Sub New()
 
         m_intWeightInOunces = 0
-        m_BSelectedService = USPSShippingTransaction.Services.FirstClass
+        m_enmSelectedService = USPSShippingTransaction.Services.FirstClass
         m_bRequestSeperateReceiptPage = False
         m_strAlternateShipFromZipCode = ""
         m_enmLabelImageType = USPSDeliveryConfirmationService.ImageTypes.None
@@ -281,11 +281,11 @@ Imports System.Text.RegularExpressions
 
     Public Property Service() As Services
         Get
-            Return m_BSelectedService
+            Return m_enmSelectedService
         End Get
         Set(ByVal Value As Services)
             If Not IsNothing(Value) Then
-                m_BSelectedService = Value
+                m_enmSelectedService = Value
             End If
         End Set
     End Property
