@@ -102,8 +102,7 @@ Imports System.Text.RegularExpressions
 
         If m_strSenderEmailAddress <> "" Then
 
-            ' Me(...) calls the default property IsEmailAddressValid.
-            If Me(m_strSenderEmailAddress) Then
+            If IsEmailAddressValid(m_strSenderEmailAddress) Then
                 ValidateEmailAddress(m_strSenderEmailAddress)
             Else
                 ErrorMessage = "INVALID SENDER EMAIL ADDRESS"
@@ -116,7 +115,7 @@ Imports System.Text.RegularExpressions
         If blnReturnvalue Then
             If m_strRecipientEmailAddress <> "" Then
 
-                If Me(m_strRecipientEmailAddress) Then
+                If IsEmailAddressValid(m_strRecipientEmailAddress) Then
                     ValidateEmailAddress(m_strRecipientEmailAddress)
                 Else
                     ErrorMessage = "INVALID RECIPIENT EMAIL ADDRESS"
