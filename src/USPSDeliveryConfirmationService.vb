@@ -6,11 +6,11 @@ Public Class USPSDeliveryConfirmationService
 
     Private m_oUSPSLicense As LicenseInfo
     Private m_oCOMKey As ComponentUnlocker
-    Private m_oDLLServices As LabelRequester
+    Private m_oLabelRequester As LabelRequester
     Private m_strDllVersion As String
     Private Const m_ksCONST_REG_PATH As String = "SOFTWARE\USPSDeliveryConfirmationTool\Settings"
     Private Const m_ksXORKEY As String = "YOUR_XOR_KEY"
-    Private m_oHelperFunctions As PrintService
+    Private m_oPrintService As PrintService
 
     Public Enum ImageTypes
         TIFF
@@ -34,10 +34,10 @@ Public Class USPSDeliveryConfirmationService
         ' Built from the registry path and key constants. The same instance goes to RequestLabel
         ' and to PrintLabel, and AssignPrinter also uses it.
         m_oCOMKey = New ComponentUnlocker(m_ksXORKEY, m_ksCONST_REG_PATH)
-        m_oDLLServices = New LabelRequester
+        m_oLabelRequester = New LabelRequester
         ' Read once here, and Version returns this cached value.
         m_strDllVersion = UspsUtilities.GetAssemblyVersion
-        m_oHelperFunctions = New PrintService
+        m_oPrintService = New PrintService
 
     End Sub
 
@@ -47,13 +47,13 @@ Public Class USPSDeliveryConfirmationService
     ''' </summary>
     Public Function PrintGraphicLabelImage(ByVal LabelResponse As USPSLabelResponse, ByRef ErrorMessage As String) As Boolean
 
-        Return m_oHelperFunctions.PrintLabel(LabelResponse, ErrorMessage, m_oCOMKey)
+        Return m_oPrintService.PrintLabel(LabelResponse, ErrorMessage, m_oCOMKey)
 
     End Function
 
     Public Function GetListOfAvailablePrinters() As String()
 
-        Return m_oHelperFunctions.GetAllPrinters()
+        Return m_oPrintService.GetAllPrinters()
 
     End Function
 
@@ -62,7 +62,7 @@ Public Class USPSDeliveryConfirmationService
     ''' </summary>
     Public Sub UnAssignPrinter()
 
-        m_oHelperFunctions.AssignedPrinter = ""
+        m_oPrintService.AssignedPrinter = ""
 
     End Sub
 
@@ -71,25 +71,25 @@ Public Class USPSDeliveryConfirmationService
         ' VerifyKey runs before the name is stored. The name itself is not checked here;
         ' IsAssignedPrinterValid reports on it.
         m_oCOMKey.VerifyKey()
-        m_oHelperFunctions.AssignedPrinter = PrinterNameToAssign
+        m_oPrintService.AssignedPrinter = PrinterNameToAssign
 
     End Sub
 
     Public ReadOnly Property IsAssignedPrinterValid() As Boolean
         Get
-            Return m_oHelperFunctions.IsAssignedPrinterValid
+            Return m_oPrintService.IsAssignedPrinterValid
         End Get
     End Property
 
     Public ReadOnly Property GetAssignedPrinterName() As String
         Get
-            Return m_oHelperFunctions.GetAssignedPrinterName
+            Return m_oPrintService.GetAssignedPrinterName
         End Get
     End Property
 
     Public ReadOnly Property IsPrinterAssigned() As Boolean
         Get
-            Return m_oHelperFunctions.IsPrinterAssigned
+            Return m_oPrintService.IsPrinterAssigned
         End Get
     End Property
 
@@ -100,7 +100,7 @@ Public Class USPSDeliveryConfirmationService
     ''' </summary>
     Public Function DeliveryConfirmationLabelRequest(ByVal TheShippingTransaction As USPSShippingTransaction) As USPSLabelResponse
 
-        Return m_oDLLServices.RequestLabel(TheShippingTransaction, m_oUSPSLicense, m_oCOMKey, USPSLabelMode.Production.ToString())
+        Return m_oLabelRequester.RequestLabel(TheShippingTransaction, m_oUSPSLicense, m_oCOMKey, USPSLabelMode.Production.ToString())
 
     End Function
 
@@ -110,7 +110,7 @@ Public Class USPSDeliveryConfirmationService
     ''' </summary>
     Public Function DeliveryConfirmationCertifyLabelRequest(ByVal TheShippingTransaction As USPSShippingTransaction) As USPSLabelResponse
 
-        Return m_oDLLServices.RequestLabel(TheShippingTransaction, m_oUSPSLicense, m_oCOMKey, USPSLabelMode.Certify.ToString())
+        Return m_oLabelRequester.RequestLabel(TheShippingTransaction, m_oUSPSLicense, m_oCOMKey, USPSLabelMode.Certify.ToString())
 
     End Function
 #End Region
@@ -143,7 +143,7 @@ Public Class USPSDeliveryConfirmationService
         ShippingTransaction.Service = USPSShippingTransaction.Services.Priority
         ShippingTransaction.LabelImageType = ImageTypes.TIFF
 
-        Return m_oDLLServices.RequestLabel(ShippingTransaction, m_oUSPSLicense, m_oCOMKey, USPSLabelMode.Test.ToString())
+        Return m_oLabelRequester.RequestLabel(ShippingTransaction, m_oUSPSLicense, m_oCOMKey, USPSLabelMode.Test.ToString())
 
     End Function
 
@@ -183,7 +183,7 @@ Public Class USPSDeliveryConfirmationService
         ShippingTransaction.CustomerReferenceNumber = "A45-3928"
         ShippingTransaction.AddressServiceRequestedFlag = True
 
-        Return m_oDLLServices.RequestLabel(ShippingTransaction, m_oUSPSLicense, m_oCOMKey, USPSLabelMode.Test.ToString())
+        Return m_oLabelRequester.RequestLabel(ShippingTransaction, m_oUSPSLicense, m_oCOMKey, USPSLabelMode.Test.ToString())
 
     End Function
 
